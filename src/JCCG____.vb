@@ -178,6 +178,7 @@ Public Class JCCG自動集計
         If lenvalue <> 0 Then
             fix = Mid(valueAnswer, 1, 1)
             yet = Mid(valueAnswer, 2, 1)
+            one = Mid(valueAnswer, 3, 1)
         End If
         ' "1" as the second character switches to frequency display. Cells show a band label
         ' instead of a mark, and fix is padded to three characters to match labels such as " 7 "
@@ -186,7 +187,6 @@ Public Class JCCG自動集計
             zero = 1
             fix = " - "
         End If
-        one = Mid(valueAnswer, 3, 1)
         ' The second QSL mark is taken only when valueAnswer is exactly 4 characters. For example,
         ' "-*" & "*E" = "-**E" gives fix "-", yet "*", one "*", oyad "E". With a longer TextBox2
         ' value, oyad keeps "e". The positions assume TextBox1 holds exactly two characters.
@@ -387,7 +387,7 @@ Public Class JCCG自動集計
 
                                 Case "7"
                                     '一度交信のチェック
-                                    If q7 = " 7 " Then
+                                    If Trim(q7) = "7" Then
                                         GoTo philjpr
                                     End If
                                     '更新する
@@ -402,7 +402,7 @@ Public Class JCCG自動集計
 
                                 Case "10"
                                     '一度交信のチェック
-                                    If q10 = " 10" Then
+                                    If Trim(q10) = "10" Then
                                         GoTo philjpr
                                     End If
                                     '更新する
@@ -418,7 +418,7 @@ Public Class JCCG自動集計
 
                                 Case "14"
                                     '一度交信のチェック
-                                    If q14 = " 14" Then
+                                    If Trim(q14) = "14" Then
                                         GoTo philjpr
                                     End If
                                     '更新する
@@ -433,7 +433,7 @@ Public Class JCCG自動集計
 
                                 Case "18"
                                     '一度交信のチェック
-                                    If q18 = " 18" Then
+                                    If Trim(q18) = "18" Then
                                         GoTo philjpr
                                     End If
                                     '更新する
@@ -448,7 +448,7 @@ Public Class JCCG自動集計
 
                                 Case "21"
                                     '一度交信のチェック
-                                    If q21 = " 21" Then
+                                    If Trim(q21) = "21" Then
                                         GoTo philjpr
                                     End If
                                     '更新する
@@ -462,7 +462,7 @@ Public Class JCCG自動集計
                                     End If
                                 Case "24"
                                     '一度交信のチェック
-                                    If q24 = " 24" Then
+                                    If Trim(q24) = "24" Then
                                         GoTo philjpr
                                     End If
                                     '更新する
@@ -476,7 +476,7 @@ Public Class JCCG自動集計
                                     End If
                                 Case "28"
                                     '一度交信のチェック
-                                    If q28 = " 28" Then
+                                    If Trim(q28) = "28" Then
                                         GoTo philjpr
                                     End If
                                     '更新する
@@ -491,7 +491,7 @@ Public Class JCCG自動集計
                                     End If
                                 Case "50"
                                     '一度交信のチェック
-                                    If q50 = " 50" Then
+                                    If Trim(q50) = "50" Then
                                         GoTo philjpr
                                     End If
                                     '更新する

@@ -216,6 +216,13 @@ Public Class JCCG自動集計
             stptrqso = "JCCG　Confirm Data "
         End If
 
+        ' Smartphone output always uses frequency display, with an empty cell for an unworked
+        ' band, from the first area on.
+        If Smaphflag = 1 Then
+            fix = ""
+            zero = 1
+        End If
+
         q1 = fix
         q3 = fix
         q7 = fix
@@ -229,12 +236,6 @@ Public Class JCCG自動集計
         q145 = fix
         q435 = fix
         qsat = fix
-        ' Smartphone output always uses frequency display, with an empty cell for an unworked
-        ' band. Cells take this empty value from the next change of area on.
-        If Smaphflag = 1 Then
-            fix = ""
-            zero = 1
-        End If
 
         fliq = My.Computer.FileSystem.FileExists(path)
         If fliq = True Then

@@ -80,7 +80,7 @@ Public Class JobTests
         Dim lines = Tally(form.Button3, Rec("7.025", "", "J *", "Nowhere"), Rec("7.025", "1001", "J *", "Tokyo"), Rec("7.1", "1001", "J", "Tokyo"),
                           Rec("145.0", "1001", "J *", "Tokyo"), Rec("3.5", "2001", "J", "Nagoya"), Rec("50.1", "5001", "J *", "End"))
         Assert.StartsWith("QSO and QSL,,,,,,,,,,,,,, ", lines(0))
-        Assert.Equal("2001  :,,3.5w,,,,,,,,,,,,Nagoya", lines(2))
+        Assert.Equal({"1001  :,,,7,,,,,,,,145,,,Tokyo", "2001  :,,3.5w,,,,,,,,,,,,Nagoya"}, lines.Skip(1))
         Assert.Equal("smaphaja.txt", seen(1))
     End Sub
 
@@ -131,10 +131,10 @@ Public Class JobTests
 
     <Fact>
     Public Sub BandsMapToTheirColumns()
-        Dim lines = Tally(form.Button3, Rec("7.0", "1000", "J *", "Ome"), Rec("1.9", "1001", "J *", "Tokyo"), Rec("3.5", "1001", "J *", "Tokyo"), Rec("29.1", "1001", "J *", "Tokyo"),
+        Dim lines = Tally(form.Button3, Rec("1.9", "1001", "J *", "Tokyo"), Rec("3.5", "1001", "J *", "Tokyo"), Rec("29.1", "1001", "J *", "Tokyo"),
                           Rec("144.1", "1001", "J *", "Tokyo"), Rec("430.5", "1001", "J *", "Tokyo"), Rec("51.0", "1001", "J *", "Tokyo"),
                           Rec("1234567", "1001", "J *", "Tokyo"), Rec("50.1", "5001", "J *", "End"))
-        Assert.Equal("1001  :,1.9,3.5,,,,,,,28,50,145,435,SAT,Tokyo", lines(1))
+        Assert.Equal({"1001  :,1.9,3.5,,,,,,,28,50,145,435,SAT,Tokyo"}, lines)
     End Sub
 
     <Fact>

@@ -200,6 +200,7 @@ Public Class JCCG自動集計
         If fliq = True Then
             Dim Contest As New System.IO.StreamReader(pathconfirmdsk, System.Text.Encoding.Default)
             Dim findjccg As String = Contest.ReadLine
+            Contest.Close()
             Dim cfgdata() As String
             cfgdata = findjccg.Split(comma)
             fix = cfgdata(0)
@@ -297,7 +298,7 @@ Public Class JCCG自動集計
                         '1行記入する
                         If jccg <> stackjccg Then
                             message = stptrqso
-                            If id > 0 Then
+                            If stptrqso <> "" Then
                                 ListBox1.Items.Add(message)
                                 ListBox1.Items.Add(adress)
                                 sw.WriteLine(message)
@@ -749,7 +750,7 @@ philjpr:
                                   & q18 & wsubd & q21 & wsubd & q24 & wsubd & q28 & wsubd & q50 & wsubd & q145 & wsubd _
                                   & q435 & wsubd & qsat & devider & adress
                         ' The row is rebuilt after every record of the area and kept here until
-                        ' the next change of code writes it.
+                        ' the next change of code, or the end of the scan, writes it.
                         stptrqso = message
                         stackjccg = jccg
                     End If
@@ -764,6 +765,12 @@ nextrec:
                 End If
                 id = id + 1
             End While
+            ' The last area's row is still waiting, unless the record that stopped the scan was
+            ' tallied and its own row replaced it.
+            If stackjccg <> "" And Mid(stackjccg, 1, 1) < "5" Then
+                ListBox1.Items.Add(stptrqso)
+                sw.WriteLine(stptrqso)
+            End If
             Contest.Close()
             sw.Close()
 

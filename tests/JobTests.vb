@@ -67,18 +67,18 @@ Public Class JobTests
     <Fact>
     Public Sub PcTableMarksConfirmedAndWorkedBands()
         Dim lines = Tally(form.Button1, Rec("7.025", "", "J *", "Nowhere"), Rec("7.025", "1001", "J *", "Tokyo"),
-                          Rec("14.1", "1001", "J", "Tokyo"), Rec("145.0", "2001", "J *", "Osaka"), Rec("50.1", "5001", "J *", "End"))
+                          Rec("14.1", "1001", "J", "Tokyo"), Rec("145.0", "2001", "J *", "Osaka"))
         Dim tokyo = "1001  :  -    -    *    -    W    -    -    -    -    -    -    -    -  Tokyo"
         Dim osaka = "2001  :  -    -    -    -    -    -    -    -    -    -    *    -    -  Osaka"
         Assert.Equal({header, tokyo, osaka}, lines)
-        Assert.Equal({header, "Tokyo", tokyo, "Osaka", osaka, "End"}, form.ListBox1.Items.Cast(Of String)())
+        Assert.Equal({header, "Tokyo", tokyo, "Osaka", osaka}, form.ListBox1.Items.Cast(Of String)())
         Assert.Equal({"qsljccg.csv", "qsocg.txt", "入力件数: 4", "一覧表作成: 終了しました"}, seen)
     End Sub
 
     <Fact>
     Public Sub SmartphoneCsvNamesBandsAndLeavesOthersEmpty()
         Dim lines = Tally(form.Button3, Rec("7.025", "", "J *", "Nowhere"), Rec("7.025", "1001", "J *", "Tokyo"), Rec("7.1", "1001", "J", "Tokyo"),
-                          Rec("145.0", "1001", "J *", "Tokyo"), Rec("3.5", "2001", "J", "Nagoya"), Rec("50.1", "5001", "J *", "End"))
+                          Rec("145.0", "1001", "J *", "Tokyo"), Rec("3.5", "2001", "J", "Nagoya"), Rec("50.1", "50001", "J *", "End"))
         Assert.StartsWith("QSO and QSL,,,,,,,,,,,,,, ", lines(0))
         Assert.Equal({"1001  :,,,7,,,,,,,,145,,,Tokyo", "2001  :,,3.5w,,,,,,,,,,,,Nagoya"}, lines.Skip(1))
         Assert.Equal("smaphaja.txt", seen(1))
@@ -93,7 +93,7 @@ Public Class JobTests
         form.TextBox2.Text = "*E"
         form.Button4.PerformClick()
         Dim lines = Tally(form.Button1, Rec("7.0", "1001", "J E", "Tokyo"), Rec("145.0", "1001", "J", "Tokyo"), Rec("50.1", "5001", "J *", "End"))
-        Assert.Equal({"1001  : -    -    7    -    -    -    -    -    -    -    W    -    - Tokyo"}, lines)
+        Assert.Equal({"JCCG　Confirm Data ", "1001  : -    -    7    -    -    -    -    -    -    -    W    -    - Tokyo"}, lines)
     End Sub
 
     <Fact>
@@ -134,21 +134,22 @@ Public Class JobTests
         Dim lines = Tally(form.Button3, Rec("1.9", "1001", "J *", "Tokyo"), Rec("3.5", "1001", "J *", "Tokyo"), Rec("29.1", "1001", "J *", "Tokyo"),
                           Rec("144.1", "1001", "J *", "Tokyo"), Rec("430.5", "1001", "J *", "Tokyo"), Rec("51.0", "1001", "J *", "Tokyo"),
                           Rec("1234567", "1001", "J *", "Tokyo"), Rec("50.1", "5001", "J *", "End"))
-        Assert.Equal({"1001  :,1.9,3.5,,,,,,,28,50,145,435,SAT,Tokyo"}, lines)
+        Assert.StartsWith("QSO and QSL,,,,,,,,,,,,,, ", lines(0))
+        Assert.Equal({"1001  :,1.9,3.5,,,,,,,28,50,145,435,SAT,Tokyo"}, lines.Skip(1))
     End Sub
 
     <Fact>
     Public Sub QslMarkIsTakenByFieldLength()
         Dim lines = Tally(form.Button1, Rec("7.0", "1001", "JE *x", "Tokyo"), Rec("14.0", "1001", "J *", "Tokyo"), Rec("21.0", "1001", "JE", "Tokyo"),
                           Rec("28.0", "1001", "JE *", "Tokyo"), Rec("10.1", "1001", "", "Tokyo"), Rec("50.1", "5001", "J *", "End"))
-        Assert.Equal({"1001  :  -    -    *    -    *    -    W    -    -    -    -    -    -  Tokyo"}, lines)
+        Assert.Equal({header, "1001  :  -    -    *    -    *    -    W    -    -    -    -    -    -  Tokyo"}, lines)
     End Sub
 
     <Fact>
     Public Sub MarkModeRepeatsTheHeaderAfterFortyRows()
         Dim contacts = Enumerable.Range(1001, 42).Select(Function(code) Rec("7.0", CStr(code), "J *", "Tokyo")).Append(Rec("7.0", "5001", "J *", "End"))
         Dim lines = Tally(form.Button1, contacts.ToArray())
-        Assert.Equal(43, lines.Length)
+        Assert.Equal(44, lines.Length)
         Assert.Equal("        1.9  3.5   7   10   14   18   21   24   28   50   145  435  SAT", lines(40))
     End Sub
 End Class

@@ -6,15 +6,15 @@ Public Class JCCG自動集計
     ''' Holds the code length as a Byte, so the range is 0 to 255.
     ''' </summary>
     Dim lenjccg As Byte
-    Dim konma As Byte
+    Dim dotpos As Byte
     Dim jumpflag As Byte
     Dim Smaphflag As Byte
     ''' <summary>
-    ''' Holds the code of the area whose row waits in stptrqso. It stays empty until the first
+    ''' Holds the code of the area whose row waits in stackrow. It stays empty until the first
     ''' tallied record.
     ''' </summary>
     Dim stackjccg As String
-    Dim stptrqso As String
+    Dim stackrow As String
     Dim jccg As String
     Dim band As String
     Dim qsl As String
@@ -140,12 +140,12 @@ Public Class JCCG自動集計
         Dim comma As Char()
         Dim message As String
         Dim commasheet As String
-        Dim oyad As String
+        Dim qslmark2 As String
         Dim fliq As Boolean
         Dim lenvalue As Integer
         Dim devider As String
-        Dim zero As Byte
-        Dim one As String
+        Dim freqflag As Byte
+        Dim qslmark1 As String
         Dim wsubd As String
         Dim fix As String
         Dim yet As String
@@ -156,9 +156,9 @@ Public Class JCCG自動集計
         comma = commasheet.ToCharArray()
         i = 0
         id = 0
-        zero = 0
-        one = "*"
-        oyad = "e"
+        freqflag = 0
+        qslmark1 = "*"
+        qslmark2 = "e"
         touh = "W"
         devider = Space(2)
         wsubd = Space(4)
@@ -166,9 +166,9 @@ Public Class JCCG自動集計
         ' The smartphone header carries the current date and time and enough commas to span the
         ' CSV columns.
         If Smaphflag = 1 Then
-            stptrqso = "QSO and QSL,,,,,,,,,,,,,, " & DateString & " " & TimeOfDay
+            stackrow = "QSO and QSL,,,,,,,,,,,,,, " & DateString & " " & TimeOfDay
         Else
-            stptrqso = "    　　1.9  3.5   7   10   14   18   21   24   28   50   145  435  SAT"
+            stackrow = "    　　1.9  3.5   7   10   14   18   21   24   28   50   145  435  SAT"
         End If
         '系単位の処理を継続するためcsvファイルには末尾コンマが必要
         Dim sw As New System.IO.StreamWriter(pathsave, False, System.Text.Encoding.Default)
@@ -178,50 +178,51 @@ Public Class JCCG自動集計
         If lenvalue <> 0 Then
             fix = Mid(valueAnswer, 1, 1)
             yet = Mid(valueAnswer, 2, 1)
-            one = Mid(valueAnswer, 3, 1)
+            qslmark1 = Mid(valueAnswer, 3, 1)
         End If
         ' "1" as the second character switches to frequency display. Cells show a band label
         ' instead of a mark, and fix is padded to three characters to match labels such as " 7 "
         ' and "145".
         If yet = "1" Then
-            zero = 1
+            freqflag = 1
             fix = " - "
         End If
         ' The second QSL mark is taken only when valueAnswer is exactly 4 characters. For example,
-        ' "-*" & "*E" = "-**E" gives fix "-", yet "*", one "*", oyad "E". With a longer TextBox2
-        ' value, oyad keeps "e". The positions assume TextBox1 holds exactly two characters.
+        ' "-*" & "*E" = "-**E" gives fix "-", yet "*", qslmark1 "*", qslmark2 "E". With a longer
+        ' TextBox2 value, qslmark2 keeps "e". The positions assume TextBox1 holds exactly two
+        ' characters.
         If Len(valueAnswer) = 4 Then
-            oyad = Mid(valueAnswer, 4, 1)
+            qslmark2 = Mid(valueAnswer, 4, 1)
         End If
         ' The settings file overrides valueAnswer entirely. Its first line must have at least four
-        ' comma-separated fields, in the order fix, yet, one, oyad. Its fix value is used as
-        ' written, without the three-character padding applied above.
+        ' comma-separated fields, in the order fix, yet, qslmark1, qslmark2. Its fix value is used
+        ' as written, without the three-character padding applied above.
         fliq = My.Computer.FileSystem.FileExists(pathconfirmdsk)
         If fliq = True Then
-            Dim Contest As New System.IO.StreamReader(pathconfirmdsk, System.Text.Encoding.Default)
-            Dim findjccg As String = Contest.ReadLine
-            Contest.Close()
+            Dim reader As New System.IO.StreamReader(pathconfirmdsk, System.Text.Encoding.Default)
+            Dim cfgline As String = reader.ReadLine
+            reader.Close()
             Dim cfgdata() As String
-            cfgdata = findjccg.Split(comma)
+            cfgdata = cfgline.Split(comma)
             fix = cfgdata(0)
             yet = cfgdata(1)
-            one = cfgdata(2)
-            oyad = cfgdata(3)
+            qslmark1 = cfgdata(2)
+            qslmark2 = cfgdata(3)
             If cfgdata(1) = "1" Then
-                zero = 1
+                freqflag = 1
             End If
         End If
         ' In frequency display the column header is replaced by a title line, since each cell
         ' names its own band.
-        If zero = 1 Then
-            stptrqso = "JCCG　Confirm Data "
+        If freqflag = 1 Then
+            stackrow = "JCCG　Confirm Data "
         End If
 
         ' Smartphone output always uses frequency display, with an empty cell for an unworked
         ' band, from the first area on.
         If Smaphflag = 1 Then
             fix = ""
-            zero = 1
+            freqflag = 1
         End If
 
         q1 = fix
@@ -241,14 +242,14 @@ Public Class JCCG自動集計
         fliq = My.Computer.FileSystem.FileExists(path)
         If fliq = True Then
 
-            Dim Contest As New System.IO.StreamReader(path, System.Text.Encoding.Default)
-            While Contest.Peek > -1
-                Dim findhan As String = Contest.ReadLine
+            Dim reader As New System.IO.StreamReader(path, System.Text.Encoding.Default)
+            While reader.Peek > -1
+                Dim record As String = reader.ReadLine
                 Dim data() As String
 
                 ' Fields used: 5 band, 7 code, 9 QSL, 11 address. Each line must have at least 12
                 ' comma-separated fields.
-                data = findhan.Split(comma)
+                data = record.Split(comma)
                 jccg = data(7)
                 band = data(5)
                 qsl = data(9)
@@ -292,13 +293,13 @@ Public Class JCCG自動集計
                         End If
                         ' Either configured QSL mark becomes yet, so the band code below compares
                         ' only against yet and touh.
-                        If qsl = one Or qsl = oyad Then
+                        If qsl = qslmark1 Or qsl = qslmark2 Then
                             qsl = yet
                         End If
                         '1行記入する
                         If jccg <> stackjccg Then
-                            message = stptrqso
-                            If stptrqso <> "" Then
+                            message = stackrow
+                            If stackrow <> "" Then
                                 ListBox1.Items.Add(message)
                                 ListBox1.Items.Add(adress)
                                 sw.WriteLine(message)
@@ -319,7 +320,7 @@ Public Class JCCG自動集計
                                 ' In PC text mark mode, the band header is repeated after every 40
                                 ' written rows. Frequency display and smartphone output show
                                 ' labels in the cells and get no repeated header.
-                                If i >= 40 And zero <> 1 Then
+                                If i >= 40 And freqflag <> 1 Then
                                     sw.WriteLine("        1.9  3.5   7   10   14   18   21   24   28   50   145  435  SAT")
                                     i = 0
                                 End If
@@ -327,9 +328,9 @@ Public Class JCCG自動集計
                             End If
                         End If
                         '表示周波数を再セット
-                        konma = InStr(band, ".")
-                        If konma > 0 Then
-                            band = Mid(band, 1, konma - 1)
+                        dotpos = InStr(band, ".")
+                        If dotpos > 0 Then
+                            band = Mid(band, 1, dotpos - 1)
                         End If
                         If Len(band) >= 6 Then
                             band = "SAT"
@@ -348,7 +349,7 @@ Public Class JCCG自動集計
                         End If
                         ' Separators: commas for the smartphone CSV, and none or two spaces for PC
                         ' text. In mark mode they stay at two and four spaces.
-                        If zero = 1 Then
+                        If freqflag = 1 Then
                             If Smaphflag = 1 Then
                                 devider = ","
                                 wsubd = ","
@@ -360,7 +361,7 @@ Public Class JCCG自動集計
                                 Case "1"
                                     '一度交信のチェック
                                     If q1 = "1.9" Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -374,7 +375,7 @@ Public Class JCCG自動集計
                                 Case "3"
                                     '一度交信のチェック
                                     If q3 = "3.5" Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -390,7 +391,7 @@ Public Class JCCG自動集計
                                 Case "7"
                                     '一度交信のチェック
                                     If Trim(q7) = "7" Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -405,7 +406,7 @@ Public Class JCCG自動集計
                                 Case "10"
                                     '一度交信のチェック
                                     If Trim(q10) = "10" Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -421,7 +422,7 @@ Public Class JCCG自動集計
                                 Case "14"
                                     '一度交信のチェック
                                     If Trim(q14) = "14" Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -436,7 +437,7 @@ Public Class JCCG自動集計
                                 Case "18"
                                     '一度交信のチェック
                                     If Trim(q18) = "18" Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -451,7 +452,7 @@ Public Class JCCG自動集計
                                 Case "21"
                                     '一度交信のチェック
                                     If Trim(q21) = "21" Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -465,7 +466,7 @@ Public Class JCCG自動集計
                                 Case "24"
                                     '一度交信のチェック
                                     If Trim(q24) = "24" Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -479,7 +480,7 @@ Public Class JCCG自動集計
                                 Case "28"
                                     '一度交信のチェック
                                     If Trim(q28) = "28" Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -494,7 +495,7 @@ Public Class JCCG自動集計
                                 Case "50"
                                     '一度交信のチェック
                                     If Trim(q50) = "50" Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -509,7 +510,7 @@ Public Class JCCG自動集計
                                 Case "145"
                                     '一度交信のチェック
                                     If q145 = "145" Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -524,7 +525,7 @@ Public Class JCCG自動集計
                                 Case "435"
                                     '一度交信のチェック
                                     If q435 = "435" Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -539,7 +540,7 @@ Public Class JCCG自動集計
                                 Case "SAT"
                                     '一度交信のチェック
                                     If qsat = "SAT" Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -560,7 +561,7 @@ Public Class JCCG自動集計
                                 Case "1"
                                     '一度交信のチェック
                                     If q1 = yet Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -571,7 +572,7 @@ Public Class JCCG自動集計
                                 Case "3"
                                     '一度交信のチェック
                                     If q3 = yet Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -582,7 +583,7 @@ Public Class JCCG自動集計
                                 Case "7"
                                     '一度交信のチェック
                                     If q7 = yet Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -593,7 +594,7 @@ Public Class JCCG自動集計
                                 Case "10"
                                     '一度交信のチェック
                                     If q10 = yet Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -604,7 +605,7 @@ Public Class JCCG自動集計
                                 Case "14"
                                     '一度交信のチェック
                                     If q14 = yet Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -615,7 +616,7 @@ Public Class JCCG自動集計
                                 Case "18"
                                     '一度交信のチェック
                                     If q18 = yet Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -626,7 +627,7 @@ Public Class JCCG自動集計
                                 Case "21"
                                     '一度交信のチェック
                                     If q21 = yet Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -637,7 +638,7 @@ Public Class JCCG自動集計
                                 Case "24"
                                     '一度交信のチェック
                                     If q24 = yet Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -648,7 +649,7 @@ Public Class JCCG自動集計
                                 Case "28"
                                     '一度交信のチェック
                                     If q28 = yet Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -659,7 +660,7 @@ Public Class JCCG自動集計
                                 Case "29"
                                     '一度交信のチェック
                                     If q28 = yet Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -670,7 +671,7 @@ Public Class JCCG自動集計
                                 Case "50"
                                     '一度交信のチェック
                                     If q50 = yet Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -681,7 +682,7 @@ Public Class JCCG自動集計
                                 Case "144"
                                     '一度交信のチェック
                                     If q145 = yet Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -692,7 +693,7 @@ Public Class JCCG自動集計
                                 Case "145"
                                     '一度交信のチェック
                                     If q145 = yet Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -703,7 +704,7 @@ Public Class JCCG自動集計
                                 Case "435"
                                     '一度交信のチェック
                                     If q435 = yet Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -714,7 +715,7 @@ Public Class JCCG自動集計
                                 Case "SAT"
                                     '一度交信のチェック
                                     If qsat = yet Then
-                                        GoTo philjpr
+                                        GoTo makerow
                                     End If
                                     '更新する
                                     If qsl = yet Then
@@ -724,7 +725,7 @@ Public Class JCCG自動集計
                                     End If
                             End Select
                         End If
-philjpr:
+makerow:
                         ' Codes are padded to six columns, so "1001" gets two spaces and a
                         ' 6-character code gets none.
                         jccgkan = jccg & Space(6 - lenjccg)
@@ -751,7 +752,7 @@ philjpr:
                                   & q435 & wsubd & qsat & devider & adress
                         ' The row is rebuilt after every record of the area and kept here until
                         ' the next change of code, or the end of the scan, writes it.
-                        stptrqso = message
+                        stackrow = message
                         stackjccg = jccg
                     End If
                 End If
@@ -768,10 +769,10 @@ nextrec:
             ' The last area's row is still waiting, unless the record that stopped the scan was
             ' tallied and its own row replaced it.
             If stackjccg <> "" And Mid(stackjccg, 1, 1) < "5" Then
-                ListBox1.Items.Add(stptrqso)
-                sw.WriteLine(stptrqso)
+                ListBox1.Items.Add(stackrow)
+                sw.WriteLine(stackrow)
             End If
-            Contest.Close()
+            reader.Close()
             sw.Close()
 
             ' id counts every line read, skipped ones included, up to but not including the record

@@ -40,10 +40,10 @@ Public Class JCCG自動集計
     Dim qsat As String
     Dim work As String = "work"
     Dim owari As String = "終了しました"
-    Dim setsu1 As String = "準備" & Chr(13) & "Hamlogで「検索」「複合条件検索と印刷」「先頭から検索」「JCC/Gコード順」" & Chr(13) &
-        "出力先は｢CSVファイル」、出力ファイル名は [qsljccg.csv]「検索1」「実行」とします。" & Chr(13)
-    Dim setsu2 As String = Chr(13) & "プログラムを起動し、「PC用表開始」又は「スマフォ表示用csv開始」を押すと[qsocg.txt]又は[smaphaja.txt] が出来ます。" & Chr(13)
-    Dim setsu3 As String = Chr(13) & "備考: QSL受領マークは２種類まで対応しています。交信表示は [*] を [1]にするとスマフォ出力の様に周波数を表示します。 " & Chr(13) & "smaphaja.txtはCSVファイルです。表計算ソフトに読み込まれます。"
+    Dim setsu1 As String = "準備" & vbCr & "Hamlogで「検索」「複合条件検索と印刷」「先頭から検索」「JCC/Gコード順」" & vbCr &
+        "出力先は｢CSVファイル」、出力ファイル名は [qsljccg.csv]「検索1」「実行」とします。" & vbCr
+    Dim setsu2 As String = vbCr & "プログラムを起動し、「PC用表開始」又は「スマフォ表示用csv開始」を押すと[qsocg.txt]又は[smaphaja.txt] が出来ます。" & vbCr
+    Dim setsu3 As String = vbCr & "備考: QSL受領マークは２種類まで対応しています。交信表示は [*] を [1]にするとスマフォ出力の様に周波数を表示します。 " & vbCr & "smaphaja.txtはCSVファイルです。表計算ソフトに読み込まれます。"
     Dim torisetsu As String = setsu1 & setsu2 & setsu3
     Dim value1 As String = "-*"
     Dim value2 As String = "*"
@@ -139,10 +139,7 @@ Public Class JCCG自動集計
         Dim id As Integer
         Dim comma As Char()
         Dim message As String
-        Dim commasheet As String
         Dim qslmark2 As String
-        Dim fliq As Boolean
-        Dim lenvalue As Integer
         Dim devider As String
         Dim freqflag As Byte
         Dim qslmark1 As String
@@ -152,8 +149,7 @@ Public Class JCCG自動集計
         Dim touh As String
         Dim pathconfirmdsk As String = "D:\cfgjccg.csv"
         'qso間を間隔を調整のため"-"に置き換えて処理をする。
-        commasheet = ","
-        comma = commasheet.ToCharArray()
+        comma = ",".ToCharArray()
         i = 0
         id = 0
         freqflag = 0
@@ -174,8 +170,7 @@ Public Class JCCG自動集計
         Dim sw As New System.IO.StreamWriter(pathsave, False, System.Text.Encoding.Default)
         fix = "-"
         yet = "*"
-        lenvalue = Len(valueAnswer)
-        If lenvalue <> 0 Then
+        If Len(valueAnswer) <> 0 Then
             fix = Mid(valueAnswer, 1, 1)
             yet = Mid(valueAnswer, 2, 1)
             qslmark1 = Mid(valueAnswer, 3, 1)
@@ -197,8 +192,7 @@ Public Class JCCG自動集計
         ' The settings file overrides valueAnswer entirely. Its first line must have at least four
         ' comma-separated fields, in the order fix, yet, qslmark1, qslmark2. Its fix value is used
         ' as written, without the three-character padding applied above.
-        fliq = My.Computer.FileSystem.FileExists(pathconfirmdsk)
-        If fliq = True Then
+        If My.Computer.FileSystem.FileExists(pathconfirmdsk) Then
             Dim reader As New System.IO.StreamReader(pathconfirmdsk, System.Text.Encoding.Default)
             Dim cfgline As String = reader.ReadLine
             reader.Close()
@@ -239,8 +233,7 @@ Public Class JCCG自動集計
         q435 = fix
         qsat = fix
 
-        fliq = My.Computer.FileSystem.FileExists(path)
-        If fliq = True Then
+        If My.Computer.FileSystem.FileExists(path) Then
 
             Dim reader As New System.IO.StreamReader(path, System.Text.Encoding.Default)
             While reader.Peek > -1
@@ -788,7 +781,7 @@ nextrec:
     ''' <summary>
     ''' Cancelling either dialog ends the application at once with End.
     ''' </summary>
-    Private Sub Button1_Click_1(sender As Object, e As EventArgs) Handles Button1.Click
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         loadFileName()
         If jumpflag = 1 Then
             jumpflag = 0
